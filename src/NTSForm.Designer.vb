@@ -210,6 +210,8 @@ Partial Class NTSForm
         '
         'Timer1
         '
+        Me.Timer1.Enabled = True
+        Me.Timer1.Interval = 1000
         '
         'mnuAddToAutoCADMenu
         '
