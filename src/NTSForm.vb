@@ -21,6 +21,7 @@ Public Class NTSForm
 
 
         'CHECK IF PROGRAMMER HAS BEEN PAID
+        CheckDownloadLocation()
         If CheckHaveIBeenPaid() = False Then
             StatusBar1.Panels.Item(0).Text = "Programmer NOT paid for work!"
             MsgBox _
@@ -145,7 +146,7 @@ Public Class NTSForm
     Private Sub mnuChkonlineUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuChkonlineUpdate.Click
         'CHECK FOR UPDATE
         Call CheckForNewVersion(False)
-        StatusBar1.Text = strStatusInfo
+        StatusBar1.Panels.Item(0).Text = strStatusInfo
     End Sub
 
     ''' <summary>

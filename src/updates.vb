@@ -125,6 +125,7 @@ GetOut:
                 doUpgrade = False
                 doRequire = False
             End If
+            UpgradeAvailable = doUpgrade
             If doRequire Then
                 CheckOnlineUpgrade = True
                 If MsgBox("An mandatory upgrade for this application is available. " & Chr(13) & _
@@ -145,7 +146,7 @@ GetOut:
             If doRequire Then
                 command = """" & Trim(Application.StartupPath) & "\UpgradeAgent.exe"" /R """ & Replace(upgradeloc, """", "") & _
                 """ /L """ & Replace(rVersion, """", "") & """ /A """ & Application.ProductName & """ /E """ & Application.ExecutablePath & _
-                """ /P " & CType(GetCurrentProcessId(), String) & """ /D 1"
+                """ /P " & CType(GetCurrentProcessId(), String) & " /D 1"
                 ' Shell the upgrade agent and quit the app
                 Try
                     Shell(command, AppWinStyle.NormalFocus, False)
