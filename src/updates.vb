@@ -189,7 +189,7 @@ GetOut:
             ' Load the file synchronously.
             ' We don't want to check until its all loaded.
             domDoc.async = False
-            domDoc.load(strNowFileSpec)
+            domDoc.loadXML(xhr.responseText)
 
             ' See if it didn't load.
             If domDoc.parseError.reason <> "" Then

@@ -14,6 +14,11 @@ Public Class DOMDocument
         Return Parse(Sub(document) document.Load(url))
     End Function
 
+    ''' <summary>Loads from a string of XML; a failure sets parseError.reason.</summary>
+    Public Function loadXML(ByVal bstrXML As String) As Boolean
+        Return Parse(Sub(document) document.LoadXml(bstrXML))
+    End Function
+
     Friend Function Parse(ByVal reader As Action(Of XmlDocument)) As Boolean
         Try
             Dim document As New XmlDocument
@@ -70,6 +75,7 @@ Public Class XMLHTTP
     Private mRequest As HttpWebRequest
     Public status As Integer
     Public responseXML As DOMDocument
+    Public responseText As String
 
     Public Sub open(ByVal bstrMethod As String, ByVal bstrUrl As String, Optional ByVal varAsync As Object = False, Optional ByVal bstrUser As String = Nothing, Optional ByVal bstrPassword As String = Nothing)
         mRequest = CType(WebRequest.Create(bstrUrl), HttpWebRequest)
@@ -77,7 +83,7 @@ Public Class XMLHTTP
         If bstrUser <> "" Then mRequest.Credentials = New NetworkCredential(bstrUser, bstrPassword)
     End Sub
 
-    ''' <summary>Sends the request; status and responseXML then hold the answer, an error status among them.</summary>
+    ''' <summary>Sends the request; status, responseText and responseXML then hold the answer, an error status among them.</summary>
     Public Sub send()
         Dim response As HttpWebResponse
         Try
@@ -87,9 +93,9 @@ Public Class XMLHTTP
         End Try
         Using reader As New StreamReader(response.GetResponseStream())
             status = CInt(response.StatusCode)
-            Dim body As String = reader.ReadToEnd()
+            responseText = reader.ReadToEnd()
             responseXML = New DOMDocument
-            responseXML.Parse(Sub(document) document.LoadXml(body))
+            responseXML.loadXML(responseText)
         End Using
         response.Close()
     End Sub

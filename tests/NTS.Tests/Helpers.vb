@@ -104,7 +104,7 @@ Class UpdateHost
     Public ReadOnly Site As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly mServer As Process
 
-    Sub New(ByVal version As String)
+    Sub New(ByVal version As String, Optional ByVal credentials As String = "")
         Dim shipped As String = Path.Combine(TestFolder, "../../../../../stubs/UpdateServer/site/UpgradeAgent")
         Directory.CreateDirectory(Path.Combine(Site, "UpgradeAgent"))
         For Each shippedFile As String In Directory.GetFiles(shipped)
@@ -112,7 +112,7 @@ Class UpdateHost
         Next
         File.WriteAllText(Path.Combine(Site, "UpgradeAgent/NTS.msi"), "NTS installer " & version)
         SetVersion(version)
-        mServer = StartProgram("UpdateServer.exe", Port & " """ & Site & """", 0)
+        mServer = StartProgram("UpdateServer.exe", Port & " """ & Site & """ " & credentials, 0)
         mServer.StandardOutput.ReadLine()
     End Sub
 

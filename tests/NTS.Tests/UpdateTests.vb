@@ -49,8 +49,8 @@ Public Class UpdateTests
     End Sub
 
     <Fact>
-    Public Sub WriteXML2StampsThisVersionIntoTheServersFile()
-        Using host As New UpdateHost("0.9.0")
+    Public Sub WriteXML2StampsThisVersionIntoTheServersFileFetchedWithTheCredentials()
+        Using host As New UpdateHost("0.9.0", "drafter:secret")
             WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & host.Port)
             Dim saved As String = Application.StartupPath & "\NTS.xml"
             Try
