@@ -11,6 +11,8 @@ Module startup
 
     Public strWheel As String
     Public newSS As AcadSelectionSet
+    ' True when the last StartAutoCAD launched AutoCAD itself rather than attaching to a running one.
+    Public bolAcadLaunched As Boolean
 
     Function FlagNTSdimensions(ByVal strLayer As String, ByVal strColor As String) As String
         Dim strOldPrompt As Boolean
@@ -120,7 +122,7 @@ Module startup
             ' StartAutoCAD has already built the menu, so this call finds the group loaded and
             ' writes nothing.
             CreateCustomMenu(Application.ProductName)
-            If objAcad.Visible = False Then objAcad.Quit()
+            If bolAcadLaunched Then objAcad.Quit()
         Else
             MsgBox("Waring AutoCAD 2000, 2002i, 2002 or 2002 is not installed" & _
                  vbCr & "The program application: " & strProductVer & " " & vbCr & "is will not run properly on this computer", _
@@ -157,6 +159,7 @@ Err_Return:
     ''' </summary>
     Function StartAutoCAD() As Boolean
         Dim bolAnswer As Boolean = False
+        bolAcadLaunched = False
         Try
             objAcad = GetObject(, "AutoCAD.Application")
             bolAnswer = True
@@ -164,6 +167,7 @@ Err_Return:
             Try
                 objAcad = CreateObject("AutoCAD.Application", "")
                 bolAnswer = True
+                bolAcadLaunched = True
             Catch
                 bolAnswer = False
             End Try
