@@ -19,7 +19,7 @@ Public Class DOMDocument
         Return Parse(Sub(document) document.LoadXml(bstrXML))
     End Function
 
-    Friend Function Parse(ByVal reader As Action(Of XmlDocument)) As Boolean
+    Private Function Parse(ByVal reader As Action(Of XmlDocument)) As Boolean
         Try
             Dim document As New XmlDocument
             reader(document)
