@@ -15,10 +15,6 @@ Public Class NTSForm
     ''' </summary>
     Public Sub StartUp()
         CheckCommandLine()
-        ' Always True here, while the menu item and the CHECKUPDATE switch pass False to
-        ' CheckForNewVersion.
-        Dim boolInternetConnection As Boolean = True
-
 
         'CHECK IF PROGRAMMER HAS BEEN PAID
         CheckDownloadLocation()
@@ -32,7 +28,7 @@ Public Class NTSForm
         End If
 
         'CHECK WEBSITE FOR NEW UPDATES
-        CheckForNewVersion(boolInternetConnection)
+        CheckForNewVersion(True)
 
         'SETUP PROGRAM DESCRIPTION
         setupStatusBar()

@@ -26,14 +26,14 @@ Module updates
         strDownloadProgramLocationUrl = domDoc.selectSingleNode("//downloadurl").text
 GetOut:
     End Sub
-    Public Sub CheckForNewVersion(ByVal bouDoumbass As Boolean)
+    Public Sub CheckForNewVersion(ByVal bolQuiet As Boolean)
         Dim strUpgradeXMLLocation As String
         strUpgradeXMLLocation = Application.ProductName & ".xml"
         If InStr(strUpgradeXMLLocation, " ") Then
             strUpgradeXMLLocation = Replace(strUpgradeXMLLocation, " ", "%20")
         End If
         If Not CheckOnlineUpgrade("http://updates.example/UpgradeAgent/" & strUpgradeXMLLocation) And Not UpgradeAvailable Then
-            If Not bouDoumbass Then
+            If Not bolQuiet Then
                 MsgBox("Update Online results: " & Chr(13) & "You have the most up to date version installed", MsgBoxStyle.Information, strProductVer)
             Else
                 strStatusInfo = "Current Version"
