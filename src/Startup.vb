@@ -15,7 +15,6 @@ Module startup
     Public bolAcadLaunched As Boolean
 
     Function FlagNTSdimensions(ByVal strLayer As String, ByVal strColor As String) As String
-        Dim strOldPrompt As Boolean
         Dim Point1(2) As Double
         Dim Point2(2) As Double
         Dim FilterType(0) As Short
@@ -202,7 +201,6 @@ StartACADagain:
         Dim sw1 As StreamWriter
         Dim i As Integer
         Dim strtempcommand As String
-        Dim strMenuName As String
         Dim strProgramPath As String = Application.ExecutablePath
         Dim strhighcomma As String = Chr(34)
         Dim strGroupName As String = Replace(strProgram, " ", "_")
@@ -265,7 +263,6 @@ StartACADagain:
             Thisdrawing.SendCommand("REDRAW" & vbCr)
             objAcad.MenuGroups.Item(strGroupName).Save(AcMenuFileType.acMenuFileCompiled)
             acadMnuGroup = objAcad.MenuGroups.Item(strGroupName)
-            strMenuName = Replace(strProgram, " ", "_")
             acadMnuGroup.Menus.InsertMenuInMenuBar(strProgram, objAcad.MenuBar.Count - 1)
 
             For i = 0 To objAcad.MenuGroups.Count - 1
@@ -282,7 +279,6 @@ StartACADagain:
         Dim sw1 As StreamWriter
         Dim i As Integer
         Dim strtempcommand As String
-        Dim strMenuName As String
         Dim strProgramPath As String = Application.ExecutablePath
         Dim strhighcomma As String = Chr(34)
         Dim strGroupName As String
@@ -364,7 +360,6 @@ StartACADagain:
             Thisdrawing.SendCommand("REDRAW" & vbCr)
             objAcad.MenuGroups.Item(strGroupName).Save(AcMenuFileType.acMenuFileCompiled)
             acadMnuGroup = objAcad.MenuGroups.Item(strGroupName)
-            strMenuName = Replace(strProgram, " ", "_")
             ' Inserts at index Count - 1, ahead of the last menu; with 10 menus on the bar it goes
             ' in at index 9.
             acadMnuGroup.Menus.InsertMenuInMenuBar(strProgram, objAcad.MenuBar.Count - 1)

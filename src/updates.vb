@@ -71,7 +71,6 @@ GetOut:
     End Function
     Public Function CheckOnlineUpgrade(ByVal UpgradeSite As String) As Boolean
 
-        Dim lngProcessID As String
         Dim rVersion, pVersion As String
         Dim domDoc As New DOMDocument
         Dim upgradeloc As String
@@ -110,8 +109,6 @@ GetOut:
             pVerRevision = CType(Mid(pVersion, InStrRev(pVersion, ".") + 1), Long)
             Dim rVerRevision As Long
             rVerRevision = CType(Mid(strCurrentVersion, InStrRev(strCurrentVersion, ".") + 1), Long)
-
-            lngProcessID = CType(GetCurrentProcessId(), String)
 
             If pVerMajor > rVerMajor Then
                 doUpgrade = True
@@ -164,9 +161,6 @@ GetOut:
         Dim xhr As New XMLHTTP
         Dim domDoc As New DOMDocument
 
-        Dim XMLnode As IXMLDOMElement
-        Dim XMLattr As IXMLDOMAttribute
-
         ' Create the strings for the version.xml file
         Dim strVersionXMLLocation As String
 
@@ -213,13 +207,12 @@ CleanupAndOut:
         Dim MYLColon As String
         Dim sw As StreamWriter
 
-        Dim strOSLocation, strProduct, strMSIFileName As String
+        Dim strProduct, strMSIFileName As String
         Dim strPV As String
 
         XMLFILENAME = Application.ProductName & ".xml"
         MYLColon = Chr(34)
 
-        strOSLocation = Application.ProductName
         strProduct = Application.ProductName
         strPV = Application.ProductVersion
         strMSIFileName = strProduct + ".msi"

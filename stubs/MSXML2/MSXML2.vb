@@ -65,12 +65,6 @@ Public Class IXMLDOMNode
     End Property
 End Class
 
-Public Interface IXMLDOMElement
-End Interface
-
-Public Interface IXMLDOMAttribute
-End Interface
-
 Public Class XMLHTTP
     Private mRequest As HttpWebRequest
     Public status As Integer
