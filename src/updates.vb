@@ -143,7 +143,7 @@ GetOut:
             If doRequire Then
                 command = """" & Trim(Application.StartupPath) & "\UpgradeAgent.exe"" /R """ & Replace(upgradeloc, """", "") & _
                 """ /L """ & Replace(rVersion, """", "") & """ /A """ & Application.ProductName & """ /E """ & Application.ExecutablePath & _
-                """ /P " & CType(GetCurrentProcessId(), String) & " /D 1"
+                """ /P " & GetCurrentProcessId() & " /D 1"
                 ' Shell the upgrade agent and quit the app
                 Try
                     Shell(command, AppWinStyle.NormalFocus, False)
@@ -172,13 +172,13 @@ GetOut:
         End If
         strNowFileSpec = strServerLocation & strVersionXMLLocation
 
-        xhr.open("GET", strNowFileSpec, CType(False, Object), strUser, strPassWord)
+        xhr.open("GET", strNowFileSpec, False, strUser, strPassWord)
         xhr.send()
 
         If xhr.status = 200 Then
 
             ' Load the file to the domDoc object as XML.
-            domDoc = CType(xhr.responseXML, DOMDocument)
+            domDoc = xhr.responseXML
 
             ' Load the file synchronously.
             ' We don't want to check until its all loaded.
