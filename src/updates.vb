@@ -204,14 +204,14 @@ CleanupAndOut:
     End Sub
     Public Sub Write_XML()
         Dim XMLFILENAME As String
-        Dim MYLColon As String
+        Dim strhighcomma As String
         Dim sw As StreamWriter
 
         Dim strProduct, strMSIFileName As String
         Dim strPV As String
 
         XMLFILENAME = Application.ProductName & ".xml"
-        MYLColon = Chr(34)
+        strhighcomma = Chr(34)
 
         strProduct = Application.ProductName
         strPV = Application.ProductVersion
@@ -222,7 +222,7 @@ CleanupAndOut:
         End If
 
         sw = File.CreateText(Application.StartupPath & "\" & XMLFILENAME)
-        sw.WriteLine("<?xml version=" & MYLColon & "1.0" & MYLColon & "?>")
+        sw.WriteLine("<?xml version=" & strhighcomma & "1.0" & strhighcomma & "?>")
         sw.WriteLine("<upgradeagent>")
         sw.WriteLine("<title>" & strProduct & "</title>")
         sw.WriteLine("<version>" & strPV & "</version>")
