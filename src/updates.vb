@@ -71,7 +71,7 @@ GetOut:
     End Function
     Public Function CheckOnlineUpgrade(ByVal UpgradeSite As String) As Boolean
 
-        Dim rVersion, pVersion As String
+        Dim strLocalFile, pVersion As String
         Dim domDoc As New DOMDocument
         Dim upgradeloc As String
         Dim command As String
@@ -95,7 +95,7 @@ GetOut:
             pVersion = domDoc.selectSingleNode("//version").text
             upgradeloc = domDoc.selectSingleNode("//url").text
 
-            rVersion = Trim(Application.StartupPath) & "\" & Mid(upgradeloc, InStrRev(upgradeloc, "/") + 1)
+            strLocalFile = Trim(Application.StartupPath) & "\" & Mid(upgradeloc, InStrRev(upgradeloc, "/") + 1)
             Dim pVerMajor As Long
             pVerMajor = CType(Microsoft.VisualBasic.Left(pVersion, InStr(1, pVersion, ".") - 1), Long)
             strCurrentVersion = Application.ProductVersion
@@ -142,7 +142,7 @@ GetOut:
 
             If doRequire Then
                 command = """" & Trim(Application.StartupPath) & "\UpgradeAgent.exe"" /R """ & Replace(upgradeloc, """", "") & _
-                """ /L """ & Replace(rVersion, """", "") & """ /A """ & Application.ProductName & """ /E """ & Application.ExecutablePath & _
+                """ /L """ & Replace(strLocalFile, """", "") & """ /A """ & Application.ProductName & """ /E """ & Application.ExecutablePath & _
                 """ /P " & GetCurrentProcessId() & " /D 1"
                 ' Shell the upgrade agent and quit the app
                 Try
